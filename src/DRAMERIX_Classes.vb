@@ -76,7 +76,7 @@ End Class
 '/// <p>Dim sVariableHere as String = Conn.GetWebData("https://your.WebSitehere.com/misc/YourPageHere?" & String.Empty)</p>
 '/// </remarks>
 Public Class Conector
-	Public Shared Function GetEncodingFromCT(ByRef ContentType As String) As String
+	Public Shared Function GetEncodingFromCT(ByVal ContentType As String) As String
 		On Error Resume Next
 		GetEncodingFromCT = Split(ContentType, "charset=", 2, CompareMethod.Text)(1).Trim(Chr(34))
 	End Function

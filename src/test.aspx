@@ -4,6 +4,7 @@
 <body>
 <form runat="server">
 <dramerix:Login id="Login" runat="server" />
+<asp:Label id="lblLogin" runat="server" />
 </form>
 </body>
 </html>

@@ -78,6 +78,8 @@ End Class
 Public Class Conector
 	Public Shared Function GetEncodingFromCT(ByVal ContentType As String) As String
 		On Error Resume Next
+		'// without a charset parameter the text is read as UTF-8
+		GetEncodingFromCT = "utf-8"
 		GetEncodingFromCT = Split(ContentType, "charset=", 2, CompareMethod.Text)(1).Trim(Chr(34))
 	End Function
 	Public Function GetWebData(ByVal URL As String) As String
@@ -85,17 +87,22 @@ Public Class Conector
 		System.Net.ServicePointManager.CertificatePolicy = New CertPolicy()
 
 		Dim req As HttpWebRequest = DirectCast(WebRequest.Create(URL), HttpWebRequest)
+		'// a gzip or deflate body is unpacked, and its Content-Encoding cleared, so the charset is read
+		req.AutomaticDecompression = DecompressionMethods.GZip Or DecompressionMethods.Deflate
 		Dim rsp As HttpWebResponse = DirectCast(req.GetResponse(), HttpWebResponse)
-		Dim Encoding As String = rsp.ContentEncoding
-		Dim sr As StreamReader
-		If Len(Encoding) = 0 Then
-			Encoding = GetEncodingFromCT(rsp.ContentType)
-		End If
-		sr = New StreamReader(rsp.GetResponseStream(), System.Text.Encoding.GetEncoding(Encoding))
-		Dim res As String = sr.ReadToEnd()
-		sr.Close()
-		rsp.Close()
-		Return res
+		Try
+			Dim Encoding As String = rsp.ContentEncoding
+			Dim sr As StreamReader
+			If Len(Encoding) = 0 Then
+				Encoding = GetEncodingFromCT(rsp.ContentType)
+			End If
+			sr = New StreamReader(rsp.GetResponseStream(), System.Text.Encoding.GetEncoding(Encoding))
+			Dim res As String = sr.ReadToEnd()
+			sr.Close()
+			Return res
+		Finally
+			rsp.Close()
+		End Try
 	End Function
 
 End Class
@@ -129,13 +136,20 @@ Public Class HttpPOST
         bytes = enc.GetBytes(urlEncode)
         req.ContentLength = bytes.Length
         stream = req.GetRequestStream
-        stream.Write(bytes, 0, bytes.Length)
-        stream.Close()
+        Try
+            stream.Write(bytes, 0, bytes.Length)
+        Finally
+            stream.Close()
+        End Try
         res = DirectCast(req.GetResponse(), HttpWebResponse)
 
-        reader = New StreamReader(res.GetResponseStream, Encoding.ASCII)
-        response = reader.ReadToEnd
-        reader.Close()
+        Try
+            reader = New StreamReader(res.GetResponseStream, Encoding.UTF8)
+            response = reader.ReadToEnd
+            reader.Close()
+        Finally
+            res.Close()
+        End Try
         SendPOST = response
     End Function
 #End Region

@@ -1,19 +1,22 @@
 Public Class HelperTests
 
     <Fact>
-    Public Sub GetWebDataDecodesTheTextByTheCharsetOfItsContentType()
+    Public Sub GetWebDataDecodesTheTextByTheCharsetOfItsContentTypeAndUtf8WithoutOne()
         Dim listener As New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:8090/")
         listener.Start()
         Dim server As Task = Task.Run(
             Sub()
-                Dim context As HttpListenerContext = listener.GetContext()
-                Dim bytes() As Byte = Encoding.GetEncoding("iso-8859-1").GetBytes("Café")
-                context.Response.ContentType = "text/html; charset=iso-8859-1"
-                context.Response.OutputStream.Write(bytes, 0, bytes.Length)
-                context.Response.Close()
+                For Each charset As String In {"iso-8859-1", Nothing}
+                    Dim context As HttpListenerContext = listener.GetContext()
+                    Dim bytes() As Byte = Encoding.GetEncoding(If(charset, "utf-8")).GetBytes("Café")
+                    context.Response.ContentType = "text/html" & If(charset Is Nothing, "", "; charset=" & charset)
+                    context.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                    context.Response.Close()
+                Next
             End Sub)
         Try
+            Assert.Equal("Café", New Conector().GetWebData("http://127.0.0.1:8090/"))
             Assert.Equal("Café", New Conector().GetWebData("http://127.0.0.1:8090/"))
         Finally
             listener.Stop()

@@ -8,6 +8,9 @@ Public Class SafeSQL
 		Return strSQL
 	End Function
 	Function SafeSQL(ByVal strSQL As String) As String
+		' percent sign first, so that text already holding %27 and the like decodes to itself
+		strSQL = strSQL.Replace("%", "%25")
+
 		' single quote (will end the sql string statement)
 		strSQL = strSQL.Replace("'", "%27")
 
@@ -34,6 +37,9 @@ Public Class SafeSQL
 
 		' Asterick 
 		SQLreturn = SQLreturn.Replace("%2A", "*")
+
+		' percent sign last
+		SQLreturn = SQLreturn.Replace("%25", "%")
 
 		Return SQLreturn
 	End Function

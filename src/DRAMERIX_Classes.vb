@@ -124,16 +124,13 @@ Public Class HttpPOST
         Dim enc As UTF8Encoding
         Dim stream As Stream
         Dim reader As StreamReader
-        Dim urlEncode As String
-        Dim u As String = URL
 
         System.Net.ServicePointManager.CertificatePolicy = New CertPolicy()
-        req = DirectCast(WebRequest.Create(u), HttpWebRequest)
+        req = DirectCast(WebRequest.Create(URL), HttpWebRequest)
         req.Method = "POST"
         req.ContentType = "application/x-www-form-urlencoded"
-        urlEncode = post
         enc = New UTF8Encoding
-        bytes = enc.GetBytes(urlEncode)
+        bytes = enc.GetBytes(post)
         req.ContentLength = bytes.Length
         stream = req.GetRequestStream
         Try

@@ -80,7 +80,7 @@ Public Class Conector
 		On Error Resume Next
 		'// without a charset parameter the text is read as UTF-8
 		GetEncodingFromCT = "utf-8"
-		GetEncodingFromCT = Split(ContentType, "charset=", 2, CompareMethod.Text)(1).Trim(Chr(34))
+		GetEncodingFromCT = Split(ContentType, "charset=", 2, CompareMethod.Text)(1).Trim(ControlChars.Quote)
 	End Function
 	Public Function GetWebData(ByVal URL As String) As String
 

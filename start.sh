@@ -6,7 +6,7 @@ cd "$(dirname "$0")"
 dotnet build src/PelviVik.vbproj -nologo -v q
 dotnet build stubs/CertificateServer -nologo -v q
 mkdir -p .run
-for pid in .run/*.pid; do [ -f "$pid" ] && kill "$(cat "$pid")" 2>/dev/null; rm -f "$pid"; done
+for pid in .run/*.pid; do [ -f "$pid" ] && { kill "$(cat "$pid")" 2>/dev/null || true; }; rm -f "$pid"; done
 sleep 1
 nohup fastcgi-mono-server4 /applications=/:"$PWD/src/" /socket=tcp:127.0.0.1:9000 > .run/fastcgi.log 2>&1 &
 echo $! > .run/fastcgi.pid
